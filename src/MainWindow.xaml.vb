@@ -45,7 +45,6 @@ Public Class MainWindow
         Try
 
 
-            Window2.Close()
             loading1.Close()
             MediaElement1.Source = New Uri(output)
             MediaElement1.Play()
@@ -146,12 +145,10 @@ Public Class MainWindow
             output = process.StandardOutput.ReadToEnd()
             process.WaitForExit()
             If output = "" Then
-                Window2.Close()
                 loading1.Close()
 
                 MessageBox.Show("Check your network connection or URL entered.")
             Else
-                Window2.Close()
                 loading1.Close()
                 Dim dlg As New Microsoft.Win32.SaveFileDialog()
 
