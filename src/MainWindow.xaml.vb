@@ -230,7 +230,7 @@ Public Class MainWindow
         Dim ver As Version = asmname.Version
         Dim subver As Integer = ver.Minor
         Try
-            Dim Request As HttpWebRequest = HttpWebRequest.Create("http://www.videotool.example/vimeo/currentversion.txt")
+            Dim Request As HttpWebRequest = HttpWebRequest.Create("https://www.videotool.example/vimeo/currentversion.txt")
             Dim Response As HttpWebResponse = Request.GetResponse
             Dim sr As New StreamReader(Response.GetResponseStream)
             Dim str As String = sr.ReadToEnd()
@@ -251,7 +251,7 @@ Public Class MainWindow
                 filename = save_dialog.FileName
 
                 Try
-                    DownloadFile("http://www.videotool.example/vimeo/setup.exe", filename)
+                    DownloadFile("https://www.videotool.example/vimeo/setup.exe", filename)
 
                 Catch ex As Exception
                     MessageBox.Show("Download Interrrupted !")
