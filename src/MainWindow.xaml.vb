@@ -34,7 +34,7 @@ Public Class MainWindow
         par = " -g """ + video_url.Replace("""", "") + """"
         process.StartInfo.UseShellExecute = False
         process.StartInfo.RedirectStandardOutput = True
-        process.StartInfo.RedirectStandardError = True
+        process.StartInfo.RedirectStandardError = False
         process.StartInfo.CreateNoWindow = True
         process.StartInfo.FileName = "dl.exe"
         process.StartInfo.Arguments = par
@@ -136,7 +136,7 @@ Public Class MainWindow
             par = " -g """ + video_url.Replace("""", "") + """"
             process.StartInfo.UseShellExecute = False
             process.StartInfo.RedirectStandardOutput = True
-            process.StartInfo.RedirectStandardError = True
+            process.StartInfo.RedirectStandardError = False
             process.StartInfo.CreateNoWindow = True
             process.StartInfo.FileName = "dl.exe"
             process.StartInfo.Arguments = par
