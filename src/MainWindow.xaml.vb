@@ -237,6 +237,7 @@ Public Class MainWindow
             currentver = str
         Catch ex As System.Exception
             MessageBox.Show("No Network Available !")
+            Exit Sub
 
         End Try
         If currentver > subver Then
