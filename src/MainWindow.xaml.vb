@@ -63,7 +63,9 @@ Public Class MainWindow
         totaltime_sec = MediaElement1.Position.Seconds
         totaltimestring = totaltime_hours.ToString("00") & ":" & totaltime_min.ToString("00") & ":" & totaltime_sec.ToString("00")
         elapsedtimelabel.Content = totaltimestring
+        RemoveHandler Slider1.ValueChanged, AddressOf Slider1_ValueChanged
         Slider1.Value = MediaElement1.Position.TotalMilliseconds
+        AddHandler Slider1.ValueChanged, AddressOf Slider1_ValueChanged
     End Sub
 
     Private Sub Window1_Loaded_3(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
