@@ -233,10 +233,12 @@ Public Class MainWindow
         Dim subver As Integer = ver.Minor
         Try
             Dim Request As HttpWebRequest = HttpWebRequest.Create("https://www.videotool.example/vimeo/currentversion.txt")
-            Dim Response As HttpWebResponse = Request.GetResponse
-            Dim sr As New StreamReader(Response.GetResponseStream)
-            Dim str As String = sr.ReadToEnd()
-            currentver = str
+            Using Response As HttpWebResponse = Request.GetResponse
+                Using sr As New StreamReader(Response.GetResponseStream)
+                    Dim str As String = sr.ReadToEnd()
+                    currentver = str
+                End Using
+            End Using
         Catch ex As System.Exception
             MessageBox.Show("No Network Available !")
             Exit Sub
