@@ -49,6 +49,7 @@ Public Class MainWindow
             MediaElement1.Source = New Uri(output)
             MediaElement1.Play()
             timer.Interval = New TimeSpan(0, 0, 0, 3, 0)
+            RemoveHandler timer.Tick, AddressOf timer_Tick
             AddHandler timer.Tick, AddressOf timer_Tick
             timer.Start()
         Catch ex As Exception
@@ -214,10 +215,10 @@ Public Class MainWindow
             Try
                 MediaElement1.Source = New Uri(vid_filename)
                 MediaElement1.Play()
-                Dim timer1 As New Windows.Threading.DispatcherTimer
-                timer1.Interval = New TimeSpan(0, 0, 0, 3, 0)
-                AddHandler timer1.Tick, AddressOf timer_Tick
-                timer1.Start()
+                timer.Interval = New TimeSpan(0, 0, 0, 3, 0)
+                RemoveHandler timer.Tick, AddressOf timer_Tick
+                AddHandler timer.Tick, AddressOf timer_Tick
+                timer.Start()
 
             Catch ex As Exception
                 MessageBox.Show("Invalid file.!")
