@@ -69,7 +69,7 @@ Public Class MainWindow
         AddHandler Slider1.ValueChanged, AddressOf Slider1_ValueChanged
     End Sub
 
-    Private Sub Window1_Loaded_3(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub Window1_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Dim screenHeight As Double
         Dim screenWidth As Double
         screenHeight = System.Windows.SystemParameters.WorkArea.Height
