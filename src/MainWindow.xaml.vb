@@ -27,7 +27,6 @@ Public Class MainWindow
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button1.Click
         MediaElement1.Stop()
         Dim loading1 As New Window2
-        loading1 = New Window2
         loading1.Show()
         timer.Stop()
         video_url = TextBox1.Text
@@ -133,7 +132,6 @@ Public Class MainWindow
             End If
 
             Dim loading1 As New Window2
-            loading1 = New Window2
             loading1.Show()
             video_url = TextBox1.Text
             par = " -g """ + video_url.Replace("""", "") + """"
@@ -272,7 +270,6 @@ Public Class MainWindow
     Private Sub Button15_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button15.Click
 
         Dim about As New Window3
-        about = New Window3
         about.Show()
 
 
