@@ -199,7 +199,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub Slider2_ValueChanged(ByVal sender As System.Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of System.Double)) Handles Slider2.ValueChanged
-        MediaElement1.Volume = Convert.ToDouble(Slider2.Value)
+        MediaElement1.Volume = Slider2.Value
     End Sub
 
     Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button13.Click
