@@ -234,8 +234,7 @@ Public Class MainWindow
             Dim Request As HttpWebRequest = HttpWebRequest.Create("https://www.videotool.example/vimeo/currentversion.txt")
             Using Response As HttpWebResponse = Request.GetResponse
                 Using sr As New StreamReader(Response.GetResponseStream)
-                    Dim str As String = sr.ReadToEnd()
-                    currentver = str
+                    currentver = sr.ReadToEnd()
                 End Using
             End Using
         Catch ex As System.Exception
